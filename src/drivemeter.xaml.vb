@@ -7,8 +7,8 @@ Imports System.Windows.Media.Imaging
 Imports System.Windows.Threading
 
 ''' <summary>
-''' Holds one Item row for each ready fixed drive, stacked in the Grid panel. A timer refreshes the
-''' rows every three seconds.
+''' Holds one Item row for each ready fixed or removable drive, stacked in the Grid panel. A timer
+''' refreshes the rows every three seconds.
 ''' </summary>
 Public Class Main
 
@@ -45,7 +45,7 @@ Public Class Main
         Dim i As Integer
 
         For i = 0 To FileIO.FileSystem.Drives.Count - 1
-            If (FileIO.FileSystem.Drives.Item(i).DriveType = IO.DriveType.Fixed) Then
+            If (FileIO.FileSystem.Drives.Item(i).DriveType = IO.DriveType.Fixed Or FileIO.FileSystem.Drives.Item(i).DriveType = IO.DriveType.Removable) Then
                 AddItem(FileIO.FileSystem.Drives.Item(i))
             End If
         Next
