@@ -7,7 +7,7 @@ Imports System.Windows.Media.Imaging
 Imports System.Windows.Threading
 
 ''' <summary>
-''' Holds one Item row for each ready fixed or removable drive, stacked in the Grid panel. A timer
+''' Holds one Item row for each ready fixed or removable drive, stacked in the Rows panel. A timer
 ''' refreshes the rows every three seconds.
 ''' </summary>
 Public Class Main
@@ -51,7 +51,7 @@ Public Class Main
         Next
         ' Each row is 25 high, plus 1 per row, minus 5. For example, 3 drives give 75 + 3 - 5 =
         ' 73.
-        Me.Height = Grid.Children.Count * 25 + Grid.Children.Count - 5
+        Me.Height = Rows.Children.Count * 25 + Rows.Children.Count - 5
         Me.MinHeight = Me.Height
 
         Timer = New DispatcherTimer()
@@ -89,14 +89,14 @@ Public Class Main
             ' For example, 465.76 - 120.50 = 345.26.
             Panel.Bar.Value = Math.Round(Drive.TotalSize / 1024 / 1024 / 1024, 2) - Math.Round(Drive.TotalFreeSpace / 1024 / 1024 / 1024, 2)
             Panel.Bar.Maximum = Math.Round(Drive.TotalSize / 1024 / 1024 / 1024, 2)
-            Grid.Children.Add(Panel)
+            Rows.Children.Add(Panel)
             ' Red means free space is at most a tenth of the total. For example, 100 GB total with
             ' 10 GB free gives a ratio of 10. When free space rounds to 0.00, the Double division
             ' gives Infinity, which also turns the bar red.
             If Math.Round(Drive.TotalSize / 1024 / 1024 / 1024, 2) / Math.Round(Drive.TotalFreeSpace / 1024 / 1024 / 1024, 2) >= 10 Then
-                DirectCast(Grid.Children(Grid.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
+                DirectCast(Rows.Children(Rows.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
             Else
-                DirectCast(Grid.Children(Grid.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
+                DirectCast(Rows.Children(Rows.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
             End If
         End If
     End Sub
@@ -108,26 +108,26 @@ Public Class Main
         Try
             Dim i As Integer
 
-            For i = 0 To Grid.Children.Count - 1
+            For i = 0 To Rows.Children.Count - 1
                 ' Only the first row whose drive is not ready is removed per tick. Exiting also
                 ' avoids indexing past the shortened collection. The remaining rows update on
                 ' later ticks.
-                If DirectCast(Grid.Children(i), Item).Info.IsReady = False Then
-                    Grid.Children.RemoveAt(i)
+                If DirectCast(Rows.Children(i), Item).Info.IsReady = False Then
+                    Rows.Children.RemoveAt(i)
                     Exit Sub
                 End If
-                If DirectCast(Grid.Children(i), Item).Info.VolumeLabel = vbNullString Then
-                    DirectCast(Grid.Children(i), Item).Label1.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(DirectCast(Grid.Children(i), Item).Info.Name, 2))
+                If DirectCast(Rows.Children(i), Item).Info.VolumeLabel = vbNullString Then
+                    DirectCast(Rows.Children(i), Item).Label1.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
                 Else
-                    DirectCast(Grid.Children(i), Item).Label1.Text = String.Format("{0} ({1})", DirectCast(Grid.Children(i), Item).Info.VolumeLabel, Left(DirectCast(Grid.Children(i), Item).Info.Name, 2))
+                    DirectCast(Rows.Children(i), Item).Label1.Text = String.Format("{0} ({1})", DirectCast(Rows.Children(i), Item).Info.VolumeLabel, Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
                 End If
-                DirectCast(Grid.Children(i), Item).Size.Text = String.Format(TryFindResource("Size"), Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2), Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2))
-                DirectCast(Grid.Children(i), Item).Bar.Value = Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) - Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2)
-                DirectCast(Grid.Children(i), Item).Bar.Maximum = Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2)
-                If Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) / Math.Round(DirectCast(Grid.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2) >= 10 Then
-                    DirectCast(Grid.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
+                DirectCast(Rows.Children(i), Item).Size.Text = String.Format(TryFindResource("Size"), Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2), Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2))
+                DirectCast(Rows.Children(i), Item).Bar.Value = Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) - Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2)
+                DirectCast(Rows.Children(i), Item).Bar.Maximum = Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2)
+                If Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) / Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2) >= 10 Then
+                    DirectCast(Rows.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
                 Else
-                    DirectCast(Grid.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
+                    DirectCast(Rows.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
                 End If
             Next
         Catch ex As Exception
