@@ -71,18 +71,18 @@ Public Class Main
         If Drive.IsReady = True Then
             Dim Panel As New Item(Drive)
             If Drive.DriveType = IO.DriveType.Removable Then
-                Panel.HardImage.Source = New BitmapImage(New Uri("/DriveMeter;component/Resources/FlashImage.png", UriKind.Relative))
+                Panel.DriveImage.Source = New BitmapImage(New Uri("/DriveMeter;component/Resources/FlashImage.png", UriKind.Relative))
             ElseIf Drive.DriveType = IO.DriveType.Fixed Then
                 ' Left(..., 2) takes the drive letter and colon, for example "C:" from "C:\". The
                 ' drive that holds the system folder gets the Windows image.
                 If Left(FileIO.FileSystem.GetDirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)).Root.Name, 2) = Left(Drive.Name, 2) Then
-                    Panel.HardImage.Source = New BitmapImage(New Uri("/DriveMeter;component/Resources/HardImage(Windows).png", UriKind.Relative))
+                    Panel.DriveImage.Source = New BitmapImage(New Uri("/DriveMeter;component/Resources/HardImage(Windows).png", UriKind.Relative))
                 End If
             End If
             If Drive.VolumeLabel = vbNullString Then
-                Panel.Label1.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(Drive.Name, 2))
+                Panel.DriveLabel.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(Drive.Name, 2))
             Else
-                Panel.Label1.Text = String.Format("{0} ({1})", Drive.VolumeLabel, Left(Drive.Name, 2))
+                Panel.DriveLabel.Text = String.Format("{0} ({1})", Drive.VolumeLabel, Left(Drive.Name, 2))
             End If
             Panel.Size.Text = String.Format(TryFindResource("Size"), Math.Round(Drive.TotalFreeSpace / 1024 / 1024 / 1024, 2), Math.Round(Drive.TotalSize / 1024 / 1024 / 1024, 2))
             ' The bar shows used space in GB as total minus free, each rounded to two decimals.
@@ -117,9 +117,9 @@ Public Class Main
                     Exit Sub
                 End If
                 If DirectCast(Rows.Children(i), Item).Info.VolumeLabel = vbNullString Then
-                    DirectCast(Rows.Children(i), Item).Label1.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
+                    DirectCast(Rows.Children(i), Item).DriveLabel.Text = String.Format(Me.TryFindResource("LocalDrive"), Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
                 Else
-                    DirectCast(Rows.Children(i), Item).Label1.Text = String.Format("{0} ({1})", DirectCast(Rows.Children(i), Item).Info.VolumeLabel, Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
+                    DirectCast(Rows.Children(i), Item).DriveLabel.Text = String.Format("{0} ({1})", DirectCast(Rows.Children(i), Item).Info.VolumeLabel, Left(DirectCast(Rows.Children(i), Item).Info.Name, 2))
                 End If
                 DirectCast(Rows.Children(i), Item).Size.Text = String.Format(TryFindResource("Size"), Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2), Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2))
                 DirectCast(Rows.Children(i), Item).Bar.Value = Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) - Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2)
