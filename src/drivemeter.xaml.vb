@@ -94,9 +94,9 @@ Public Class Main
             ' 10 GB free gives a ratio of 10. When free space rounds to 0.00, the Double division
             ' gives Infinity, which also turns the bar red.
             If Math.Round(Drive.TotalSize / 1024 / 1024 / 1024, 2) / Math.Round(Drive.TotalFreeSpace / 1024 / 1024 / 1024, 2) >= 10 Then
-                DirectCast(Rows.Children(Rows.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
+                Panel.Bar.Foreground = New SolidColorBrush(Colors.Red)
             Else
-                DirectCast(Rows.Children(Rows.Children.Count - 1), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
+                Panel.Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
             End If
         End If
     End Sub
@@ -125,7 +125,7 @@ Public Class Main
                 DirectCast(Rows.Children(i), Item).Bar.Value = Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) - Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2)
                 DirectCast(Rows.Children(i), Item).Bar.Maximum = Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2)
                 If Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalSize / 1024 / 1024 / 1024, 2) / Math.Round(DirectCast(Rows.Children(i), Item).Info.TotalFreeSpace / 1024 / 1024 / 1024, 2) >= 10 Then
-                    DirectCast(Rows.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(255, 0, 0))
+                    DirectCast(Rows.Children(i), Item).Bar.Foreground = New SolidColorBrush(Colors.Red)
                 Else
                     DirectCast(Rows.Children(i), Item).Bar.Foreground = New SolidColorBrush(Color.FromRgb(49, 170, 219))
                 End If
@@ -138,8 +138,8 @@ Public Class Main
         Dim locale As New ResourceDictionary()
         If System.IO.File.Exists(String.Format("{0}\Localization\{1}.locale.xaml", path, name)) Then
             locale.Source = New Uri(String.Format("{0}\Localization\{1}.locale.xaml", path, name))
-        ElseIf System.IO.File.Exists(String.Format("{0}\Localization\English.locale.xaml", path, name)) Then
-            locale.Source = New Uri(String.Format("{0}\Localization\English.locale.xaml", path, name))
+        ElseIf System.IO.File.Exists(String.Format("{0}\Localization\English.locale.xaml", path)) Then
+            locale.Source = New Uri(String.Format("{0}\Localization\English.locale.xaml", path))
         Else
             MessageBox.Show(name & "localization file not found!", Nothing, MessageBoxButton.OK, MessageBoxImage.Exclamation)
         End If

@@ -18,7 +18,7 @@ Public Class Item
 
 #End Region
 
-    Sub New(ByRef Drive As IO.DriveInfo)
+    Sub New(ByVal Drive As IO.DriveInfo)
         InitializeComponent()
         Info = Drive
     End Sub
